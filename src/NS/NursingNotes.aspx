@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" CodeFile="NursingNotes.aspx.vb" Inherits="NS_NursingNotes" %>
+<%@ Page Language="VB" AutoEventWireup="false" CodeBehind="NursingNotes.aspx.vb" Inherits="NS_NursingNotes" %>
 
 <%@ Register Assembly="CKEditor.NET" Namespace="CKEditor.NET" TagPrefix="CKEditor" %>
 
@@ -183,6 +183,7 @@
                     <tr>
                         <td colspan="6">
                             <div id="Div_Nursing_Notes_List" style="clear: both;">
+                                <table width="100%" cellpadding="2" cellspacing="0" border="0">
                                                
                                                 </HeaderTemplate>
                                                 <ItemTemplate>
@@ -255,10 +256,10 @@
                                             <tr>
                                                 <td style="height: 150px; vertical-align: top;width:350px; ">
                                                     <div class="alertMsgScroll">
-                                                        <table cellpadding="2" cellspacing="0" border="0" width="100%">
                                                             <asp:Repeater ID="rptTemplate" runat="server">
 
                                                                 <HeaderTemplate>
+                                                                    <table cellpadding="2" cellspacing="0" border="0" width="100%">
                                                                     <tr>
 
                                                                        
@@ -288,11 +289,10 @@
                                             <tr>
                                                 <td align="right">
                                                           <input type="button" id="btnClose" runat="server" value="Close"  title="Close" class="NewButton" style="width:80px;"/>
+                                                          </td></tr></table>
                                             </div>
                                                              
                                                             
-                                                         </div>
-                             </div>
 
 
 

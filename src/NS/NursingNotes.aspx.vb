@@ -9,7 +9,7 @@ Imports Cylaza.Sysatro.CAS.SqlDataLayer
 Imports System.Resources
 
 
-Class NS_NursingNotes
+Public Class NS_NursingNotes
     Inherits System.Web.UI.Page
     Implements System.Web.SessionState.IRequiresSessionState
 
