@@ -11,9 +11,10 @@ Namespace Cylaza.Sysatro.CAS.Domain
                 " WHERE n.IPNO = @p0 AND n.ENTRYDATE >= @p1 ORDER BY n.ENTRYDATE, n.REQNO", ipNo, fromDate)
             table.Columns.Add("Slno", GetType(Integer))
             table.Columns.Add("NursingNote_Date", GetType(String))
+            Dim genFunction As New GenFunction
             For i As Integer = 0 To table.Rows.Count - 1
                 table.Rows(i)("Slno") = i + 1
-                table.Rows(i)("NursingNote_Date") = CDate(table.Rows(i)("ENTRYDATE")).ToString("dd/MM/yyyy hh:mm:ss tt", CultureInfo.InvariantCulture)
+                table.Rows(i)("NursingNote_Date") = genFunction.GetDateString(CDate(table.Rows(i)("ENTRYDATE")), "dd/MM/yyyy hh:mm:ss tt")
             Next
             Return table
         End Function
