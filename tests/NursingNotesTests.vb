@@ -56,6 +56,9 @@ Public Class NursingNotesTests
         Assert.Equal({"rptNursingNotes$ctl02$imgEdit"}, Regex.Matches(html, "rptNursingNotes\$ctl\d+\$imgEdit").Cast(Of Match).Select(Function(m) m.Value).Distinct())
         Assert.Contains("checked=""checked""", Regex.Match(html, "<input[^>]*ChkPrecautionAlert[^>]*>").Value)
         Assert.Contains("$('#btSave').attr('disabled','disabled');", html)
+        Dim noOutlet As New Browser
+        noOutlet.SignIn("T1", "")
+        Assert.Contains("rptNursingNotes$ctl02$imgEdit", noOutlet.Open(query))
     End Sub
 
     <Fact>

@@ -351,7 +351,7 @@ Public Class NS_NursingNotes
         Dim OutletCode As String = ""
 
         If String.IsNullOrEmpty(Session("OutletCode")) Then
-            Ip_no = Me.Div_IP_Number.InnerText
+            Ip_no = Request.Item("IpNo")
             OutletCode = objhodslssBll.GetOutLetCode(Ip_no)
             objData = ObjNsBLL.GetNurseParam(OutletCode)
         Else
