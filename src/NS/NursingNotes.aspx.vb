@@ -345,14 +345,14 @@ Public Class NS_NursingNotes
     Private Sub LoadHospitalTime()
         Dim objData As NurseStationDto = New NurseStationDto
         Dim ObjNsBLL As NurseStationBLL = New NurseStationBLL
-        Dim objhodslssBll As New Cylaza.Sysatro.CAS.Domain.IPNursingNotesBLL
+        Dim objNursingNoteBll As New Cylaza.Sysatro.CAS.Domain.IPNursingNotesBLL
         Dim Ip_no As String = ""
 
         Dim OutletCode As String = ""
 
         If String.IsNullOrEmpty(Session("OutletCode")) Then
             Ip_no = Request.Item("IpNo")
-            OutletCode = objhodslssBll.GetOutLetCode(Ip_no)
+            OutletCode = objNursingNoteBll.GetOutLetCode(Ip_no)
             objData = ObjNsBLL.GetNurseParam(OutletCode)
         Else
             objData = ObjNsBLL.GetNurseParam(Session("OutletCode"))
