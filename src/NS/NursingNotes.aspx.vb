@@ -147,7 +147,6 @@ Public Class NS_NursingNotes
         Try
             dtNursingNote = objIpNursingNote.GetNursingNotes(IpNumber, DateTime.MinValue, Request.Item("Conn"))
 
-            Dim SrNo As Integer = 0
             If dtNursingNote.Rows.Count > 0 Then
                 Me.rptNursingNotes.DataSource = dtNursingNote
                 rptNursingNotes.DataBind()
@@ -248,7 +247,6 @@ Public Class NS_NursingNotes
 
         _genFun.ConvertToDate(Me.txtNNDate.Value, Entry_date, "dd/MM/yyyy hh:mm:ss tt")
 
-        Dim HospWardTimeInHours = _HospTime
 
         If Request.Item("Callfrom") = "DT" Then
             ' do nothing
