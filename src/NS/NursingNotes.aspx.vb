@@ -413,12 +413,12 @@ Public Class NS_NursingNotes
                 _genFun.RunScript(Me, "$('#btSave').attr('disabled', false);", True)
                 Dim LblDate As Label = CType(e.Item.FindControl("LblDate"), Label)
                 Me.txtNNDate.Value = LblDate.Text
-                Dim txtNursingNote As Label = CType(e.Item.FindControl("LblNursingNote"), Label)
-                Me.txtNursingNotes.Text = txtNursingNote.Text
+                Dim LblNursingNote As Label = CType(e.Item.FindControl("LblNursingNote"), Label)
+                Me.txtNursingNotes.Text = LblNursingNote.Text
                 Dim LblPlanOfAction As Label = CType(e.Item.FindControl("LblPlanOfAction"), Label)
                 Me.TxtPlanofAction.Value = LblPlanOfAction.Text
-                Dim lblPrecAlert As HtmlInputHidden = CType(e.Item.FindControl("hidPrecAlert"), HtmlInputHidden)
-                strPrecAlert = lblPrecAlert.Value
+                Dim hidPrecAlert As HtmlInputHidden = CType(e.Item.FindControl("hidPrecAlert"), HtmlInputHidden)
+                strPrecAlert = hidPrecAlert.Value
                 Me.hidReqNo.Value = e.CommandArgument.ToString
                 Select Case strPrecAlert
                     Case "N" : Me.ChkPrecautionAlert.Checked = False
