@@ -1,4 +1,4 @@
-' The page's jobs, through the running site on an empty database (test.sh).
+' What the Nursing Notes page does, through the running site on an empty database (test.sh).
 Public Class NursingNotesTests
 
     Private Const Save As String = "__EVENTTARGET"
